@@ -54,10 +54,14 @@ Partial Public Class ImageDashboard
             Dim tempFile As New FileInfo("ClipResultTemp.jpg")
             Dim sourceFile As String = tempFile.FullName
             Dim targetFile As String = dlg.FileName
-            File.Copy(sourceFile, targetFile, True)
-            ' The panel hides only after the copy succeeds. This handler has no catch, so a failed
-            ' copy leaves it visible and the exception propagates.
-            Visibility = Windows.Visibility.Collapsed
+            Try
+                File.Copy(sourceFile, targetFile, True)
+                ' The panel hides only after the copy succeeds; a failed copy, such as one before
+                ' any crop, leaves it visible and shows its message.
+                Visibility = Windows.Visibility.Collapsed
+            Catch ex As Exception
+                MessageBox.Show(ex.Message.ToString)
+            End Try
         End If
     End Sub
 
@@ -65,15 +69,17 @@ Partial Public Class ImageDashboard
         Try
             Dim currentImage As New FileInfo("ClipResultTemp.jpg")
             Dim filePath As String = currentImage.FullName
-            Dim exifFile = New ExifTools(filePath)
+            Dim newFilename As String
+            Using exifFile = New ExifTools(filePath)
 
-            exifFile.Copyright = Me.MetaDataText.Text
-            currentImage = New FileInfo("ClipTextTemp.jpg")
-            Dim newFilename As String = currentImage.FullName
-            ' The tags are saved to a second file and then copied over the working copy. If any
-            ' step throws, the event is not raised and only the message is shown.
-            exifFile.Save(newFilename)
-            exifFile.Dispose()
+                exifFile.Copyright = Me.MetaDataText.Text
+                currentImage = New FileInfo("ClipTextTemp.jpg")
+                newFilename = currentImage.FullName
+                ' The tags are saved to a second file and then copied over the working copy. If any
+                ' step throws, the working copy is let go, the event is not raised and only the
+                ' message is shown.
+                exifFile.Save(newFilename)
+            End Using
             File.Copy(newFilename, filePath, True)
 
 
