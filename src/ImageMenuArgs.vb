@@ -10,14 +10,7 @@ Public Class ImageMenuArgs : Inherits RoutedEventArgs
 
     Public Sub New(ByVal routedEvent As RoutedEvent, ByVal ZoomFactor As Double, ByVal Rotation As Double, ByVal IsFlipHorizontal As Boolean, ByVal IsFlipVertical As Boolean, ByVal IsResetClipToTarget As Boolean)
         MyBase.New(routedEvent)
-        ' These defaults are always overwritten below; nothing is validated, so values arrive
-        ' exactly as passed.
-        m_ZoomFactor = 1.0
-        m_Rotation = 0.0
-        m_IsFlipHorizontal = False
-        m_IsFlipVertical = False
-        m_IsResetClipToTarget = True
-
+        ' Nothing is validated, so values arrive exactly as passed.
         m_ZoomFactor = ZoomFactor
         m_Rotation = Rotation
         m_IsFlipHorizontal = IsFlipHorizontal
