@@ -46,8 +46,6 @@ Partial Public Class ImageDashboard
         ' A Nothing result compares to Nothing, which If treats as False, so only an explicit OK
         ' proceeds.
         If result = True Then
-            Dim filename As String = dlg.FileName
-
             ' This relative name resolves against the process's current directory, so the file
             ' copied is whichever ClipResultTemp.jpg sits there, not the picture the load button
             ' wrote to ClipSourceTemp.jpg.
@@ -60,7 +58,7 @@ Partial Public Class ImageDashboard
                 ' any crop, leaves it visible and shows its message.
                 Visibility = Windows.Visibility.Collapsed
             Catch ex As Exception
-                MessageBox.Show(ex.Message.ToString)
+                MessageBox.Show(ex.Message)
             End Try
         End If
     End Sub
@@ -86,7 +84,7 @@ Partial Public Class ImageDashboard
             Dim newEventArgs = New RoutedEventArgs(ImageDashboard.MetaDataChangedEvent)
             RaiseEvent MetaDataChanged(Me, newEventArgs)
         Catch ex As Exception
-            MessageBox.Show(ex.Message.ToString)
+            MessageBox.Show(ex.Message)
         End Try
 
     End Sub
@@ -102,17 +100,17 @@ Partial Public Class ImageDashboard
             Dim result? As Boolean = dlg.ShowDialog()
             If result = True Then
                 Dim currentImage As New FileInfo("ClipSourceTemp.jpg")
-                Dim sourceFile As String = currentImage.FullName
-                Dim targetFile As String = dlg.FileName
+                Dim clipSourceFile As String = currentImage.FullName
+                Dim selectedFile As String = dlg.FileName
                 ' The file keeps its bytes unchanged even though the name ends in .jpg. Overwrite
                 ' lets a new load replace the last one.
-                File.Copy(targetFile, sourceFile, True)
+                File.Copy(selectedFile, clipSourceFile, True)
 
                 Dim fileLoadedArgs = New RoutedEventArgs(ImageDashboard.FileLoadedEvent)
                 RaiseEvent FileLoaded(Me, fileLoadedArgs)
             End If
         Catch ex As Exception
-            MessageBox.Show(ex.Message.ToString)
+            MessageBox.Show(ex.Message)
         End Try
 
     End Sub
