@@ -16,7 +16,7 @@ Public Class SmartImageUserControl
     ''' The 200 default matches the Image's XAML size; each change is pushed to TargetImage and to
     ''' the next crop rectangle.
     ''' </summary>
-    Public Shared TargetHeightProperty As DependencyProperty = DependencyProperty.Register("TargetHeight", GetType(Double), GetType(SmartImageUserControl), New UIPropertyMetadata(CDbl(200), New PropertyChangedCallback(AddressOf OnTargetHeightPropertyChanged)))
+    Public Shared TargetHeightProperty As DependencyProperty = DependencyProperty.Register("TargetHeight", GetType(Double), GetType(SmartImageUserControl), New UIPropertyMetadata(200.0, New PropertyChangedCallback(AddressOf OnTargetHeightPropertyChanged)))
     Public Property TargetHeight As Double
         Get
             Return CDbl(GetValue(TargetHeightProperty))
@@ -26,11 +26,11 @@ Public Class SmartImageUserControl
         End Set
     End Property
     Private Shared Sub OnTargetHeightPropertyChanged(ByVal d As DependencyObject, ByVal args As DependencyPropertyChangedEventArgs)
-        Dim myUioc As SmartImageUserControl = CType(d, SmartImageUserControl)
-        myUioc.TargetImage.Height = CDbl(args.NewValue)
+        Dim myControl As SmartImageUserControl = CType(d, SmartImageUserControl)
+        myControl.TargetImage.Height = CDbl(args.NewValue)
     End Sub
 
-    Public Shared TargetWidthProperty As DependencyProperty = DependencyProperty.Register("TargetWidth", GetType(Double), GetType(SmartImageUserControl), New UIPropertyMetadata(CDbl(200), New PropertyChangedCallback(AddressOf OnTargetWidthPropertyChanged)))
+    Public Shared TargetWidthProperty As DependencyProperty = DependencyProperty.Register("TargetWidth", GetType(Double), GetType(SmartImageUserControl), New UIPropertyMetadata(200.0, New PropertyChangedCallback(AddressOf OnTargetWidthPropertyChanged)))
     Public Property TargetWidth As Double
         Get
             Return CDbl(GetValue(TargetWidthProperty))
@@ -40,8 +40,8 @@ Public Class SmartImageUserControl
         End Set
     End Property
     Private Shared Sub OnTargetWidthPropertyChanged(ByVal d As DependencyObject, ByVal args As DependencyPropertyChangedEventArgs)
-        Dim myUioc As SmartImageUserControl = CType(d, SmartImageUserControl)
-        myUioc.TargetImage.Width = CDbl(args.NewValue)
+        Dim myControl As SmartImageUserControl = CType(d, SmartImageUserControl)
+        myControl.TargetImage.Width = CDbl(args.NewValue)
     End Sub
 
 
@@ -60,7 +60,6 @@ Public Class SmartImageUserControl
         InitializeComponent()
         ' Bindings in the XAML resolve against the control itself.
         Me.DataContext = Me
-        Dim myImageTools As New ImageTools
         ' This background texture stays shown until a crop result replaces it.
         Me.TargetImage.Source = New BitmapImage(New Uri("pack://application:,,,/SmartImage;component/Resources/backgroundtexture.png"))
 
@@ -69,20 +68,20 @@ Public Class SmartImageUserControl
     Private Sub createMainPopUpMenu()
         cmMain = New ContextMenu()
         ' Create some command menu items with handlers.
-        Dim myMenuItem As New MenuItem
-        myMenuItem.Header = "Dashboard"
-        Dim myMenuItem1 As New MenuItem
-        myMenuItem1.Header = "Cancel"
-        Dim myMenuItem2 As New MenuItem
-        myMenuItem2.Header = "Paste"
-        cmMain.Items.Add(myMenuItem1)
-        cmMain.Items.Add(myMenuItem)
-        cmMain.Items.Add(myMenuItem2)
+        Dim dashboardMenuItem As New MenuItem
+        dashboardMenuItem.Header = "Dashboard"
+        Dim cancelMenuItem As New MenuItem
+        cancelMenuItem.Header = "Cancel"
+        Dim pasteMenuItem As New MenuItem
+        pasteMenuItem.Header = "Paste"
+        cmMain.Items.Add(cancelMenuItem)
+        cmMain.Items.Add(dashboardMenuItem)
+        cmMain.Items.Add(pasteMenuItem)
         cmMainRoutedEventHandler = New RoutedEventHandler(AddressOf MainPopUpOnClick)
         cmMain.AddHandler(MenuItem.ClickEvent, cmMainRoutedEventHandler)
         Me.ContextMenu = cmMain
     End Sub
-    Private Sub MainPopUpOnClick(ByVal sender As [Object], ByVal args As RoutedEventArgs)
+    Private Sub MainPopUpOnClick(ByVal sender As Object, ByVal args As RoutedEventArgs)
         Dim mi As MenuItem = TryCast(args.Source, MenuItem)
         ' Dispatch is by header text, so renaming a menu item's Header stops its case from
         ' matching.
@@ -130,7 +129,7 @@ Public Class SmartImageUserControl
         createMainPopUpMenu()
 
     End Sub
-    Private Sub ImageCropper_CropResult1(sender As Object, e As RoutedEventArgs) Handles ImageCropper.CropResult
+    Private Sub ImageCropper_CropResult(sender As Object, e As RoutedEventArgs) Handles ImageCropper.CropResult
         Me.TargetImage.Source = ImageTools.GetBitmapImage("ClipResultTemp.jpg")
         Me.ImageCropper.Image = Nothing
         Me.Dashboard.Visibility = Windows.Visibility.Visible
@@ -149,7 +148,7 @@ Public Class SmartImageUserControl
         Dim myNewImage As New System.IO.FileInfo("ClipResultTemp.jpg")
         Me.ImgUrl = myNewImage.FullName
         Dim myExif As New ExifTools(Me.ImgUrl)
-        ImageTextBlock.Text = "Image courtesy of " & myExif.Copyright.ToString()
+        ImageTextBlock.Text = "Image courtesy of " & myExif.Copyright
         myExif.Dispose()
     End Sub
 
