@@ -165,7 +165,7 @@ Partial Public Class ImageCropper
             Dim cropResultArgs = New RoutedEventArgs(ImageCropper.CropResultEvent)
             RaiseEvent CropResult(Me, cropResultArgs)
         Catch ex As Exception
-            MessageBox.Show(ex.Message.ToString)
+            MessageBox.Show(ex.Message)
         End Try
     End Sub
 
